@@ -1,0 +1,300 @@
+Imports System.IO
+Imports System.Text
+
+Public Class Form1
+    Private filePath As String
+    Public isStopped As Boolean
+
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Start runs before the form is first shown, so the file dialog appears first and Start
+        ' itself calls Me.Show once the header text is ready.
+        Me.Start()
+    End Sub
+
+
+    Private Sub Start()
+        ' On Cancel the method returns early, leaving the previous filePath, title and header text
+        ' in place.
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
+            filePath = OpenFileDialog1.FileName
+            Me.Text = "WAV Player - " & filePath
+        Else
+            Return
+        End If
+
+        isStopped = False
+
+        Dim bytes() As Byte = System.IO.File.ReadAllBytes(filePath)
+        Dim s As String = System.IO.File.ReadAllText(filePath)
+
+        Dim sb As New StringBuilder()
+        sb.AppendLine($"chunkID: {Mid(s, 1, 4)}")
+        sb.AppendLine($"chunkSize: {GetChunkSize(bytes, 4)}")
+
+        Dim fileType = ""
+        ' Takes bytes 8 to 15 as eight characters, so a standard file shows "WAVEfmt " here.
+        For i = 1 To 8
+            fileType = fileType & ChrW(bytes(7 + i))
+        Next
+        sb.AppendLine($"chunkID: {fileType}")
+        sb.AppendLine($"chunkSize: {GetChunkSize(bytes, 16)}")
+
+        Dim compressionCode As Integer
+        compressionCode = GetShort(bytes, 20)
+        sb.Append($"Compression Code: {compressionCode}, ")
+        If (compressionCode = 1) Then
+            sb.Append($"not compressed {Chr(13) & Chr(10)}")
+            Dim channels As Integer
+            channels = GetShort(bytes, 22)
+            sb.Append($"Channels: {channels}")
+            If (channels = 1) Then
+                sb.Append($", Mono {Chr(13) & Chr(10)}")
+            ElseIf (channels = 2) Then
+                sb.Append($", Stereo {Chr(13) & Chr(10)}")
+            Else
+                sb.Append($"{Chr(13) & Chr(10)}")
+            End If
+            sb.AppendLine($"Sample Rate: {GetInt(bytes, 24)}")
+
+            sb.AppendLine($"Average Bytes/sec: {GetInt(bytes, 28)}")
+
+            sb.AppendLine($"Block Align: {GetShort(bytes, 32)}")
+            sb.AppendLine($"Bits per Sample: {GetShort(bytes, 34)}")
+
+            Dim dbDuration As Double = CSng(FileDossier.MCI.GetMediaLength(filePath)) / 1000.0
+
+            Dim strDuration As String = dbDuration.ToString
+            ' ToString follows the current culture, so a comma decimal separator is swapped for a
+            ' point, e.g. "2,5" becomes "2.5".
+            Dim intPosition As Integer = InStr(1, strDuration, ",")
+            If intPosition > 0 Then
+                Mid(strDuration, intPosition, 1) = "."
+            End If
+
+            sb.AppendLine($"Duration: {strDuration}")
+
+        Else
+            Select Case compressionCode
+                Case &H1
+                    sb.Append($"PCM/uncompressed {Chr(13) & Chr(10)}")
+                Case &H2
+                    sb.Append($"Microsoft ADPCM {Chr(13) & Chr(10)}")
+                Case &H6
+                    sb.Append($"ITU G.711 a-law {Chr(13) & Chr(10)}")
+                Case &H7
+                    sb.Append($"ITU G.711 µ-law {Chr(13) & Chr(10)}")
+                Case &H11
+                    sb.Append($"IMA ADPCM {Chr(13) & Chr(10)}")
+                Case &H14
+                    sb.Append($"ITU G.723 ADPCM (Yamaha) {Chr(13) & Chr(10)}")
+                Case &H31
+                    sb.Append($"GSM 6.10 {Chr(13) & Chr(10)}")
+                Case &H40
+                    sb.Append($"ITU G.721 ADPCM {Chr(13) & Chr(10)}")
+                Case &H50
+                    sb.Append($"MPEG {Chr(13) & Chr(10)}")
+                ' &HFFFF is the Integer 65535, which is what GetShort yields for bytes FF FF.
+                Case &HFFFF
+                    sb.Append($"Experimental {Chr(13) & Chr(10)}")
+                Case Else
+                    sb.Append($"unknown compression {Chr(13) & Chr(10)}")
+            End Select
+
+        End If
+
+
+        RichTextBox1.Text = sb.ToString
+        Me.Show()
+        ' Lets the form paint the header text before LoadWav runs.
+        Application.DoEvents()
+
+        LoadWav(filePath)
+    End Sub
+
+    Private Function ReadUInt(ByVal br As BinaryReader, ByVal position As Int64, ByVal length As Integer) As UInteger
+        ' Seeks from the start of the stream on every call. BinaryReader reads little-endian, and
+        ' any length other than 1, 2 or 4 throws ArgumentException.
+        br.BaseStream.Seek(position, SeekOrigin.Begin)
+        Select Case length
+            Case 1
+                Return br.ReadByte()
+            Case 2
+                Return br.ReadUInt16()
+            Case 4
+                Return br.ReadUInt32()
+            Case Else
+                Throw New ArgumentException("Unsupported length")
+        End Select
+    End Function
+
+    Private Sub LoadWav(ByVal wavName As String)
+        Dim sb As New StringBuilder()
+        Dim bytes() As Byte = System.IO.File.ReadAllBytes(filePath)
+        ' With ASCII every byte becomes exactly one character, so Mid position n lines up with
+        ' byte offset n-1.
+        Dim s As String = System.IO.File.ReadAllText(filePath, Encoding.ASCII)
+
+
+        'Bytes
+        '@0  = Signature 	 "RIFF"  4 Bytes
+        '@4  = buffer length      4 Bytes (uint32)
+        '@8  = Filetype header 	 "WAVE"  4 Bytes
+        '@12 = Format chunk header"fmt " 4 Bytes
+        '@16 = Format length 	 16 00 00 00 // 4 Bytes
+        '@20 =  Sample format     01 00 	 // 2 Bytes
+        '                        01 00 = 1 = PCM
+        '				   other numbers represent some form of compression.
+        '@22 =Channel Count       02 00 = 2 (1 = Mono, 2 = Stereo, etc.)
+        '@24 =Sample Rate         44 AC 00 00 //4 Bytes (44,100 = sample count per sample)
+        '@28 =Average bytes/sec   			 //4 Bytes
+        '@32 = Frame size         //2 Bytes
+        '@34 = Sample bit deapth  //2bytes
+        'Sample bit deapth 16 = 16 bit, 8=8bit 
+
+        'SIGNATURE (RIFF)
+        Dim chunkId As String = Mid(s, 1, 4)
+        sb.AppendLine($"chunkID: {chunkId}")
+        ' Debugger.Break only pauses; execution then continues, so an unexpected value is still
+        ' shown.
+        If (chunkId <> "RIFF") Then
+            System.Diagnostics.Debugger.Break()
+        End If
+
+        Dim chunkSize As Integer = GetChunkSize(bytes, 4)
+        sb.AppendLine($"chunkSize: {chunkSize}")
+
+        Dim fileType As String = Mid(s, 9, 4)
+        sb.AppendLine($"fileType: {fileType}")
+        If (fileType <> "WAVE") Then
+            System.Diagnostics.Debugger.Break()
+        End If
+
+        Dim subChunkId As String = Mid(s, 13, 4)
+        sb.AppendLine($"chunkID: {subChunkId}")
+        If (subChunkId <> "fmt ") Then
+            System.Diagnostics.Debugger.Break()
+        End If
+
+        Dim subChunkSize As Integer = GetChunkSize(bytes, 16)
+        sb.AppendLine($"chunkSize: {subChunkSize}")
+
+        Dim compressionCode As Integer
+        compressionCode = GetShort(bytes, 20)
+        sb.Append($"Compression Code: {compressionCode}, ")
+        If (compressionCode = 1) Then
+            sb.Append($"not compressed {Chr(13) & Chr(10)}")
+            Dim channels As Integer
+            channels = GetShort(bytes, 22)
+            sb.Append($"Channels: {channels}")
+            If (channels = 1) Then
+                sb.Append($", Mono {Chr(13) & Chr(10)}")
+            ElseIf (channels = 2) Then
+                sb.Append($", Stereo {Chr(13) & Chr(10)}")
+            Else
+                System.Diagnostics.Debugger.Break()
+                sb.Append($"{Chr(13) & Chr(10)}")
+            End If
+
+            Dim rate As Integer
+            rate = GetInt(bytes, 24)
+            sb.AppendLine($"Sample Rate: {rate}")
+            ' Rates other than these three are still accepted and displayed; only the break marks
+            ' them.
+            If rate <> 11000 And rate <> 11025 And rate <> 22050 Then
+                System.Diagnostics.Debugger.Break()
+            End If
+
+            Dim avgbytesPerSec As Integer
+            avgbytesPerSec = GetInt(bytes, 28)
+            sb.AppendLine($"Average Bytes/sec: {avgbytesPerSec}")
+            If avgbytesPerSec <> 11025 And avgbytesPerSec <> 22050 And avgbytesPerSec <> 44100 Then
+                System.Diagnostics.Debugger.Break()
+            End If
+
+            Dim blockAlign As Integer = GetShort(bytes, 32)
+            sb.AppendLine($"Block Align: {blockAlign}")
+            If blockAlign <> 1 And blockAlign <> 2 Then
+                System.Diagnostics.Debugger.Break()
+            End If
+
+            Dim bitsPerSample As Integer = GetShort(bytes, 34)
+            sb.AppendLine($"Bits per Sample: {bitsPerSample}")
+            If bitsPerSample <> 8 And bitsPerSample <> 16 Then
+                System.Diagnostics.Debugger.Break()
+            End If
+
+            Dim dbDuration As Double = CSng(FileDossier.MCI.GetMediaLength(filePath)) / 1000.0
+
+            Dim strDuration As String = dbDuration.ToString
+            Dim intPosition As Integer = InStr(1, strDuration, ",")
+            If intPosition > 0 Then
+                Mid(strDuration, intPosition, 1) = "."
+            End If
+
+            sb.AppendLine($"Duration: {strDuration}")
+
+            ' The data tag is read at byte 36, which holds only when the fmt chunk length at byte
+            ' 16 is 16 (12 + 8 + 16 = 36).
+            Dim dataChunkId As String = Mid(s, 37, 4)
+            sb.AppendLine($"chunkID: {dataChunkId}")
+            If (dataChunkId <> "data") Then
+                System.Diagnostics.Debugger.Break()
+            End If
+
+            Dim dataChunkSize As Integer = GetChunkSize(bytes, 40)
+            sb.AppendLine($"chunkSize: {dataChunkSize}")
+
+            Dim wav As WavFile = WavFile.Load(wavName)
+            Console.WriteLine($"Channels: {wav.Channels}")
+            Console.WriteLine($"Sample Rate: {wav.SampleRate}")
+            Console.WriteLine($"Bits: {wav.BitsPerSample}")
+            Console.WriteLine($"Bytes: {wav.AudioData.Length}")
+
+            Dim sample16Bits As Short() = WavFile.Get16BitSamples(wav.AudioData)
+            WavFile.PlayPCM(sample16Bits, wav.Channels, wav.SampleRate, wav.BitsPerSample)
+
+            ' After the PCM samples are handed to PlayPCM, the same file is also given to the
+            ' media player control.
+            AxWindowsMediaPlayer1.URL = filePath
+
+        Else
+            ' Non-PCM files get no further header lines and are not played here.
+            System.Diagnostics.Debugger.Break()
+        End If
+
+    End Sub
+
+
+    Private Function GetChunkSize(aa() As Byte, startIndex As Integer) As String
+        ' Three bytes, little-endian: for example 24 08 00 gives 36 + 256 * 8 = 2084.
+        Return (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString()
+    End Function
+
+    Private Function GetShort(aa() As Byte, startIndex As Integer) As String
+        ' Little-endian 16-bit value, unsigned, 0 to 65535. For example 01 00 gives 1. The String
+        ' result is converted back when assigned to an Integer.
+        Return (aa(startIndex) + (256 * aa(startIndex + 1))).ToString()
+    End Function
+
+    Private Function GetInt(aa() As Byte, startIndex As Integer) As String
+        ' Same three-byte little-endian sum as GetChunkSize. For example the rate bytes 44 AC 00
+        ' give 68 + 256 * 172 = 44100.
+        Return (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString()
+    End Function
+
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        Start()
+    End Sub
+
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+        ' Replay re-reads the file from disk, so it needs a file chosen earlier through Start.
+        isStopped = False
+        LoadWav(filePath)
+    End Sub
+
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        isStopped = True
+    End Sub
+
+
+End Class
