@@ -1,0 +1,90 @@
+Imports System.IO
+
+''' <summary>The jobs of WAVView, through the form the program shows (its default instance).</summary>
+Public Class FormTests
+    Implements IDisposable
+
+    Private ReadOnly files As New List(Of String)
+    Private ReadOnly console As New StringWriter
+    Private ReadOnly savedOut As TextWriter = System.Console.Out
+
+    Public Sub New()
+        System.Console.SetOut(console)
+    End Sub
+
+    Private Function Wav(format As Short, channels As Short, rate As Integer, bits As Short, dataLength As Integer) As String
+        files.Add(MakeWav(TempWav(), format, channels, rate, bits, dataLength))
+        Return files.Last()
+    End Function
+
+    ''' <summary>Shows the program's form, whose Load answers the Open dialog with fileName.</summary>
+    Private Function Open(fileName As String) As Form1
+        AnswerDialog(fileName)
+        Dim form = WAVView.My.MyProject.Forms.Form1
+        form.Show()
+        Return form
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        System.Console.SetOut(savedOut)
+        WAVView.My.MyProject.Forms.Form1.Dispose()
+        files.ForEach(AddressOf File.Delete)
+    End Sub
+
+    <Fact>
+    Sub StartRunsTheMainFormWhichOpensTheDialog()
+        Dim path = Wav(6, 1, 8000, 8, 800)
+        Dim title As String = Nothing, isDefaultInstance As Boolean
+        AnswerDialog(path)
+        After(300, Sub()
+                       Dim mainForm = WAVView.My.MyProject.Application.OpenForms.OfType(Of Form1)().Single()
+                       isDefaultInstance = mainForm Is WAVView.My.MyProject.Forms.Form1
+                       title = mainForm.Text
+                       mainForm.Close()
+                   End Sub)
+        WAVView.My.MyProject.Application.Run(New String() {})
+        Assert.True(isDefaultInstance)
+        Assert.Equal("WAV Player - " & path, title)
+    End Sub
+
+    <Theory>
+    <InlineData(2, 44100, 16, 88200, "Stereo", "0.5")>
+    <InlineData(1, 11025, 8, 2205, "Mono", "0.2")>
+    Sub OpenPcmShowsHeaderAndPlays(channels As Short, rate As Integer, bits As Short, dataLength As Integer,
+                                   layout As String, duration As String)
+        Dim path = Wav(1, channels, rate, bits, dataLength)
+        Dim form = Open(path)
+        Dim blockAlign = channels * bits \ 8
+        Assert.Equal("WAV Player - " & path, form.Text)
+        Dim shown = Lines(form)
+        For Each line In {"chunkID: RIFF", $"chunkSize: {36 + dataLength}", "Compression Code: 1, not compressed",
+                          $"Channels: {channels}, {layout}", $"Sample Rate: {rate}",
+                          $"Average Bytes/sec: {rate * blockAlign}", $"Block Align: {blockAlign}",
+                          $"Bits per Sample: {bits}", $"Duration: {duration}"}
+            Assert.Contains(line, shown)
+        Next
+        Assert.Equal({$"Channels: {channels}", $"Sample Rate: {rate}", $"Bits: {bits}", $"Bytes: {dataLength}"},
+                     console.ToString().Split({Environment.NewLine}, StringSplitOptions.None).Take(4))
+    End Sub
+
+    <Fact>
+    Sub OpenCompressedShowsItsCodeAndPlaysNothing()
+        Dim path = Wav(6, 1, 8000, 8, 800)
+        Dim form = Open(path)
+        Assert.Equal({"chunkID: RIFF", "chunkSize: 836", "chunkID: WAVEfmt", "chunkSize: 16",
+                      "Compression Code: 6, ITU G.711 a-law", ""}, Lines(form))
+        Assert.Equal("", console.ToString())
+    End Sub
+
+    <Fact>
+    Sub CancelKeepsThePreviousFile()
+        Dim path = Wav(1, 1, 8000, 8, 800)
+        Dim form = Open(path)
+        Dim text = form.RichTextBox1.Text
+        AnswerDialog(Nothing)
+        form.Button1.PerformClick()
+        Assert.Equal("WAV Player - " & path, form.Text)
+        Assert.Equal(text, form.RichTextBox1.Text)
+    End Sub
+
+End Class
