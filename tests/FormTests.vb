@@ -64,7 +64,8 @@ Public Class FormTests
             Assert.Contains(line, shown)
         Next
         Assert.Equal({$"Channels: {channels}", $"Sample Rate: {rate}", $"Bits: {bits}", $"Bytes: {dataLength}"},
-                     console.ToString().Split({Environment.NewLine}, StringSplitOptions.None).Take(4))
+                     console.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Equal(path, form.AxWindowsMediaPlayer1.URL)
     End Sub
 
     <Fact>
@@ -74,6 +75,7 @@ Public Class FormTests
         Assert.Equal({"chunkID: RIFF", "chunkSize: 836", "chunkID: WAVEfmt", "chunkSize: 16",
                       "Compression Code: 6, ITU G.711 a-law", ""}, Lines(form))
         Assert.Equal("", console.ToString())
+        Assert.Equal("", form.AxWindowsMediaPlayer1.URL)
     End Sub
 
     <Fact>
@@ -85,6 +87,36 @@ Public Class FormTests
         form.Button1.PerformClick()
         Assert.Equal("WAV Player - " & path, form.Text)
         Assert.Equal(text, form.RichTextBox1.Text)
+    End Sub
+
+    <Fact>
+    Sub PlayReadsTheFileAgainAndPlaysItInRealTime()
+        Dim path = Wav(1, 1, 8000, 8, 800)
+        Dim form = Open(path)
+        MakeWav(path, 1, 2, 8000, 16, 9600)
+        Dim capture = TempWav()
+        files.Add(capture)
+        Environment.SetEnvironmentVariable("WINMM_CAPTURE", capture)
+        Dim watch = Stopwatch.StartNew()
+        Try
+            form.Button2.PerformClick()
+        Finally
+            Environment.SetEnvironmentVariable("WINMM_CAPTURE", Nothing)
+        End Try
+        Assert.InRange(watch.ElapsedMilliseconds, 300, 2000)
+        Assert.Equal(File.ReadAllBytes(path), File.ReadAllBytes(capture))
+        Assert.Equal(path, form.AxWindowsMediaPlayer1.URL)
+    End Sub
+
+    <Fact>
+    Sub StopEndsPlaybackBeforeTheSoundsEnd()
+        Dim path = Wav(1, 1, 8000, 8, 800)
+        Dim form = Open(path)
+        MakeWav(path, 1, 1, 8000, 8, 24000)
+        After(200, AddressOf form.Button3.PerformClick)
+        Dim watch = Stopwatch.StartNew()
+        form.Button2.PerformClick()
+        Assert.InRange(watch.ElapsedMilliseconds, 200, 1500)
     End Sub
 
 End Class
