@@ -243,6 +243,7 @@ Public Class Form1
 
             Dim dataChunkSize As Integer = GetChunkSize(bytes, 40)
             sb.AppendLine($"chunkSize: {dataChunkSize}")
+            RichTextBox1.Text = sb.ToString
 
             Dim wav As WavFile = WavFile.Load(wavName)
             Console.WriteLine($"Channels: {wav.Channels}")
@@ -266,8 +267,9 @@ Public Class Form1
 
 
     Private Function GetChunkSize(aa() As Byte, startIndex As Integer) As String
-        ' Three bytes, little-endian: for example 24 08 00 gives 36 + 256 * 8 = 2084.
-        Return (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString()
+        ' Four bytes, little-endian (uint32), summed as Long: for example 24 08 00 00 gives
+        ' 36 + 256 * 8 = 2084.
+        Return (aa(startIndex) + (256L * aa(startIndex + 1)) + (65536L * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString()
     End Function
 
     Private Function GetShort(aa() As Byte, startIndex As Integer) As String
@@ -277,8 +279,8 @@ Public Class Form1
     End Function
 
     Private Function GetInt(aa() As Byte, startIndex As Integer) As String
-        ' Same three-byte little-endian sum as GetChunkSize. For example the rate bytes 44 AC 00
-        ' give 68 + 256 * 172 = 44100.
+        ' Three-byte little-endian sum, enough for the rate fields it reads. For example the rate
+        ' bytes 44 AC 00 give 68 + 256 * 172 = 44100.
         Return (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString()
     End Function
 

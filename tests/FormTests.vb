@@ -90,6 +90,19 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Sub LoadWavShowsItsFullHeaderWhilePlaying()
+        Dim dataLength = 192000 * 32 * 3
+        Dim path = Wav(1, 8, 192000, 32, dataLength)
+        Dim shown As String() = Nothing
+        After(500, Sub() shown = Lines(WAVView.My.MyProject.Forms.Form1))
+        Open(path)
+        For Each line In {"chunkID: RIFF", $"chunkSize: {New FileInfo(path).Length - 8}", "fileType: WAVE",
+                          "chunkID: fmt", "chunkSize: 16", "chunkID: data", $"chunkSize: {dataLength}"}
+            Assert.Contains(line, shown)
+        Next
+    End Sub
+
+    <Fact>
     Sub PlayReadsTheFileAgainAndPlaysItInRealTime()
         Dim path = Wav(1, 1, 8000, 8, 800)
         Dim form = Open(path)
