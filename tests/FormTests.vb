@@ -35,13 +35,13 @@ Public Class FormTests
     Sub StartRunsTheMainFormWhichOpensTheDialog()
         Dim path = Wav(6, 1, 8000, 8, 800)
         Dim title As String = Nothing, isDefaultInstance As Boolean
-        AnswerDialog(path)
-        After(300, Sub()
-                       Dim mainForm = WAVView.My.MyProject.Application.OpenForms.OfType(Of Form1)().Single()
-                       isDefaultInstance = mainForm Is WAVView.My.MyProject.Forms.Form1
-                       title = mainForm.Text
-                       mainForm.Close()
-                   End Sub)
+        ' Load has no more messages to pump once the dialog is answered, so this runs after it.
+        AnswerDialog(path, Sub() After(300, Sub()
+                                                Dim mainForm = WAVView.My.MyProject.Application.OpenForms.OfType(Of Form1)().Single()
+                                                isDefaultInstance = mainForm Is WAVView.My.MyProject.Forms.Form1
+                                                title = mainForm.Text
+                                                mainForm.Close()
+                                            End Sub))
         WAVView.My.MyProject.Application.Run(New String() {})
         Assert.True(isDefaultInstance)
         Assert.Equal("WAV Player - " & path, title)
@@ -92,10 +92,12 @@ Public Class FormTests
     <Fact>
     Sub LoadWavShowsItsFullHeaderWhilePlaying()
         Dim dataLength = 192000 * 32 * 3
-        Dim path = Wav(1, 8, 192000, 32, dataLength)
+        Dim path = Wav(1, 1, 8000, 8, 800)
+        Dim form = Open(path)
+        MakeWav(path, 1, 8, 192000, 32, dataLength)
         Dim shown As String() = Nothing
-        After(500, Sub() shown = Lines(WAVView.My.MyProject.Forms.Form1))
-        Open(path)
+        After(100, Sub() shown = Lines(form))
+        form.Button2.PerformClick()
         For Each line In {"chunkID: RIFF", $"chunkSize: {New FileInfo(path).Length - 8}", "fileType: WAVE",
                           "chunkID: fmt", "chunkSize: 16", "chunkID: data", $"chunkSize: {dataLength}"}
             Assert.Contains(line, shown)

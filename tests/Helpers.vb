@@ -36,9 +36,9 @@ Module Helpers
 
     ''' <summary>
     ''' Starts a Timer that finds the Open dialog once it is up, types the file name and clicks
-    ''' Open, or clicks Cancel when fileName is Nothing.
+    ''' Open, or clicks Cancel when fileName is Nothing; then calls answered, if given.
     ''' </summary>
-    Sub AnswerDialog(fileName As String)
+    Sub AnswerDialog(fileName As String, Optional answered As Action = Nothing)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
@@ -51,6 +51,7 @@ Module Helpers
                         CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
                 End If
                 CType(controls.First(Function(c) c.Text = If(fileName Is Nothing, "Cancel", "Open")), Button).PerformClick()
+                answered?.Invoke()
             End Sub
         timer.Start()
     End Sub
