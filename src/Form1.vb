@@ -154,10 +154,11 @@ Public Class Form1
         'SIGNATURE (RIFF)
         Dim chunkId As String = Mid(s, 1, 4)
         sb.AppendLine($"chunkID: {chunkId}")
-        ' Debugger.Break only pauses; execution then continues, so an unexpected value is still
-        ' shown.
+        ' The breaks fire only under an attached debugger (without one, Debugger.Break would stop
+        ' the program); the debugger pauses there and execution then continues, so an unexpected
+        ' value is still shown.
         If (chunkId <> "RIFF") Then
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End If
 
         Dim chunkSize As Integer = GetChunkSize(bytes, 4)
@@ -166,13 +167,13 @@ Public Class Form1
         Dim fileType As String = Mid(s, 9, 4)
         sb.AppendLine($"fileType: {fileType}")
         If (fileType <> "WAVE") Then
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End If
 
         Dim subChunkId As String = Mid(s, 13, 4)
         sb.AppendLine($"chunkID: {subChunkId}")
         If (subChunkId <> "fmt ") Then
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End If
 
         Dim subChunkSize As Integer = GetChunkSize(bytes, 16)
@@ -191,36 +192,36 @@ Public Class Form1
             ElseIf (channels = 2) Then
                 sb.Append($", Stereo {Chr(13) & Chr(10)}")
             Else
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
                 sb.Append($"{Chr(13) & Chr(10)}")
             End If
 
             Dim rate As Integer
             rate = GetInt(bytes, 24)
             sb.AppendLine($"Sample Rate: {rate}")
-            ' Rates other than these three are still accepted and displayed; only the break marks
-            ' them.
+            ' Rates other than these three are still accepted and displayed; only the break, under
+            ' a debugger, marks them.
             If rate <> 11000 And rate <> 11025 And rate <> 22050 Then
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
             Dim avgbytesPerSec As Integer
             avgbytesPerSec = GetInt(bytes, 28)
             sb.AppendLine($"Average Bytes/sec: {avgbytesPerSec}")
             If avgbytesPerSec <> 11025 And avgbytesPerSec <> 22050 And avgbytesPerSec <> 44100 Then
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
             Dim blockAlign As Integer = GetShort(bytes, 32)
             sb.AppendLine($"Block Align: {blockAlign}")
             If blockAlign <> 1 And blockAlign <> 2 Then
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
             Dim bitsPerSample As Integer = GetShort(bytes, 34)
             sb.AppendLine($"Bits per Sample: {bitsPerSample}")
             If bitsPerSample <> 8 And bitsPerSample <> 16 Then
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
             Dim dbDuration As Double = CSng(FileDossier.MCI.GetMediaLength(filePath)) / 1000.0
@@ -238,7 +239,7 @@ Public Class Form1
             Dim dataChunkId As String = Mid(s, 37, 4)
             sb.AppendLine($"chunkID: {dataChunkId}")
             If (dataChunkId <> "data") Then
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
             Dim dataChunkSize As Integer = GetChunkSize(bytes, 40)
@@ -260,7 +261,7 @@ Public Class Form1
 
         Else
             ' Non-PCM files get no further header lines and are not played here.
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End If
 
     End Sub
