@@ -234,15 +234,21 @@ Public Class Form1
 
             sb.AppendLine($"Duration: {strDuration}")
 
-            ' The data tag is read at byte 36, which holds only when the fmt chunk length at byte
-            ' 16 is 16 (12 + 8 + 16 = 36).
-            Dim dataChunkId As String = Mid(s, 37, 4)
+            ' The data tag follows the fmt chunk (byte 20 + its length at byte 16, so 36 for a length
+            ' of 16) and any other chunks before it, each 8 header bytes, its length and a pad byte
+            ' after an odd length.
+            Dim dataOffset As Long = 20 + subChunkSize
+            Do While dataOffset + 8 < bytes.Length AndAlso Mid(s, dataOffset + 1, 4) <> "data"
+                Dim otherChunkSize As Long = GetChunkSize(bytes, dataOffset + 4)
+                dataOffset += 8 + otherChunkSize + otherChunkSize Mod 2
+            Loop
+            Dim dataChunkId As String = Mid(s, dataOffset + 1, 4)
             sb.AppendLine($"chunkID: {dataChunkId}")
             If (dataChunkId <> "data") Then
                 If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
 
-            Dim dataChunkSize As Integer = GetChunkSize(bytes, 40)
+            Dim dataChunkSize As Integer = GetChunkSize(bytes, dataOffset + 4)
             sb.AppendLine($"chunkSize: {dataChunkSize}")
             RichTextBox1.Text = sb.ToString
 

@@ -79,7 +79,8 @@ Public Class WavFile
             If wave <> "WAVE" Then Throw New Exception("Invalid WAV file.")
 
             ' Each pass reads one chunk header (4-byte ID, 4-byte size) and then consumes or skips
-            ' exactly that chunk's body, so the stream stays aligned on the next header.
+            ' exactly that chunk's body and, after an odd size, its pad byte, so the stream stays
+            ' aligned on the next header.
             Do While reader.BaseStream.Position < reader.BaseStream.Length
                 Dim chunkID As String = New String(reader.ReadChars(4))
                 ' Stops when the file ends right after a chunk ID, before trying to read a size
@@ -109,6 +110,7 @@ Public Class WavFile
                 Else
                     reader.BaseStream.Seek(chunkSize, SeekOrigin.Current)
                 End If
+                If chunkSize Mod 2 = 1 Then reader.BaseStream.Seek(1, SeekOrigin.Current)
             Loop
         End Using
         Return wav

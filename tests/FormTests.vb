@@ -12,8 +12,9 @@ Public Class FormTests
         System.Console.SetOut(console)
     End Sub
 
-    Private Function Wav(format As Short, channels As Short, rate As Integer, bits As Short, dataLength As Integer) As String
-        files.Add(MakeWav(TempWav(), format, channels, rate, bits, dataLength))
+    Private Function Wav(format As Short, channels As Short, rate As Integer, bits As Short, dataLength As Integer,
+                         Optional fmtLength As Integer = 16, Optional listLength As Integer = 0) As String
+        files.Add(MakeWav(TempWav(), format, channels, rate, bits, dataLength, fmtLength, listLength))
         Return files.Last()
     End Function
 
@@ -50,17 +51,19 @@ Public Class FormTests
     <Theory>
     <InlineData(2, 44100, 16, 88200, "Stereo", "0.5")>
     <InlineData(1, 11025, 8, 2205, "Mono", "0.2")>
+    <InlineData(1, 8000, 8, 801, "Mono", "0.1", 18, 3)>
     Sub OpenPcmShowsHeaderAndPlays(channels As Short, rate As Integer, bits As Short, dataLength As Integer,
-                                   layout As String, duration As String)
-        Dim path = Wav(1, channels, rate, bits, dataLength)
+                                   layout As String, duration As String,
+                                   Optional fmtLength As Integer = 16, Optional listLength As Integer = 0)
+        Dim path = Wav(1, channels, rate, bits, dataLength, fmtLength, listLength)
         Dim form = Open(path)
         Dim blockAlign = channels * bits \ 8
         Assert.Equal("WAV Player - " & path, form.Text)
         Dim shown = Lines(form)
-        For Each line In {"chunkID: RIFF", $"chunkSize: {36 + dataLength}", "Compression Code: 1, not compressed",
+        For Each line In {"chunkID: RIFF", $"chunkSize: {New FileInfo(path).Length - 8}", "Compression Code: 1, not compressed",
                           $"Channels: {channels}, {layout}", $"Sample Rate: {rate}",
                           $"Average Bytes/sec: {rate * blockAlign}", $"Block Align: {blockAlign}",
-                          $"Bits per Sample: {bits}", $"Duration: {duration}"}
+                          $"Bits per Sample: {bits}", $"Duration: {duration}", "chunkID: data", $"chunkSize: {dataLength}"}
             Assert.Contains(line, shown)
         Next
         Assert.Equal({$"Channels: {channels}", $"Sample Rate: {rate}", $"Bits: {bits}", $"Bytes: {dataLength}"},

@@ -4,21 +4,30 @@ Imports System.Text
 ''' <summary>Small WAV files made for the tests, and the Open dialog answered as a user would.</summary>
 Module Helpers
 
-    ''' <summary>Writes a WAV file with a 16-byte fmt chunk and a data chunk of the given length.</summary>
+    ''' <summary>
+    ''' Writes a WAV file with a fmt chunk of fmtLength bytes, then, for a listLength above 0, a LIST
+    ''' chunk of that length and its pad byte after an odd length, then a data chunk of dataLength.
+    ''' </summary>
     Function MakeWav(path As String, format As Short, channels As Short, rate As Integer, bits As Short,
-                     dataLength As Integer) As String
+                     dataLength As Integer, Optional fmtLength As Integer = 16, Optional listLength As Integer = 0) As String
         Dim blockAlign = CShort(channels * bits \ 8)
         Using writer As New BinaryWriter(File.Create(path))
             writer.Write(Encoding.ASCII.GetBytes("RIFF"))
-            writer.Write(36 + dataLength)
+            writer.Write(20 + fmtLength + If(listLength > 0, 8 + listLength + listLength Mod 2, 0) + dataLength)
             writer.Write(Encoding.ASCII.GetBytes("WAVEfmt "))
-            writer.Write(16)
+            writer.Write(fmtLength)
             writer.Write(format)
             writer.Write(channels)
             writer.Write(rate)
             writer.Write(rate * blockAlign)
             writer.Write(blockAlign)
             writer.Write(bits)
+            writer.Write(New Byte(fmtLength - 17) {})
+            If listLength > 0 Then
+                writer.Write(Encoding.ASCII.GetBytes("LIST"))
+                writer.Write(listLength)
+                writer.Write(New Byte(listLength + listLength Mod 2 - 1) {})
+            End If
             writer.Write(Encoding.ASCII.GetBytes("data"))
             writer.Write(dataLength)
             Dim data(dataLength - 1) As Byte
