@@ -296,7 +296,9 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        ' Replay re-reads the file from disk, so it needs a file chosen earlier through Start.
+        ' Replay re-reads the file from disk, so it needs a file chosen earlier through Start; until
+        ' then it does nothing.
+        If filePath Is Nothing Then Return
         isStopped = False
         LoadWav(filePath)
     End Sub

@@ -83,8 +83,12 @@ Public Class FormTests
 
     <Fact>
     Sub CancelKeepsThePreviousFile()
+        Dim form = Open(Nothing)
+        form.Button2.PerformClick()
+        Assert.Equal("", form.RichTextBox1.Text)
         Dim path = Wav(1, 1, 8000, 8, 800)
-        Dim form = Open(path)
+        AnswerDialog(path)
+        form.Button1.PerformClick()
         Dim text = form.RichTextBox1.Text
         AnswerDialog(Nothing)
         form.Button1.PerformClick()
