@@ -262,7 +262,9 @@ Public Class Form1
             WavFile.PlayPCM(sample16Bits, wav.Channels, wav.SampleRate, wav.BitsPerSample)
 
             ' After the PCM samples are handed to PlayPCM, the same file is also given to the
-            ' media player control.
+            ' media player control, which waits for its own play button rather than playing it
+            ' a second time.
+            AxWindowsMediaPlayer1.settings.autoStart = False
             AxWindowsMediaPlayer1.URL = filePath
 
         Else
@@ -305,6 +307,7 @@ Public Class Form1
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         isStopped = True
+        AxWindowsMediaPlayer1.Ctlcontrols.stop()
     End Sub
 
 

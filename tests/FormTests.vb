@@ -69,6 +69,7 @@ Public Class FormTests
         Assert.Equal({$"Channels: {channels}", $"Sample Rate: {rate}", $"Bits: {bits}", $"Bytes: {dataLength}"},
                      console.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
         Assert.Equal(path, form.AxWindowsMediaPlayer1.URL)
+        Assert.Equal(WMPLib.WMPPlayState.wmppsReady, form.AxWindowsMediaPlayer1.playState)
     End Sub
 
     <Fact>
@@ -134,6 +135,9 @@ Public Class FormTests
     Sub StopEndsPlaybackBeforeTheSoundsEnd()
         Dim path = Wav(1, 1, 8000, 8, 800)
         Dim form = Open(path)
+        form.AxWindowsMediaPlayer1.Ctlcontrols.play()
+        form.Button3.PerformClick()
+        Assert.Equal(WMPLib.WMPPlayState.wmppsStopped, form.AxWindowsMediaPlayer1.playState)
         MakeWav(path, 1, 1, 8000, 8, 24000)
         After(200, AddressOf form.Button3.PerformClick)
         Dim watch = Stopwatch.StartNew()
