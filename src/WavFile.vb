@@ -155,27 +155,29 @@ Public Class WavFile
             .dwBufferLength = CType(size, UInt32)
         }
 
-        result = waveOutPrepareHeader(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
-        If result <> 0 Then Throw New Exception("PrepareHeader failed")
-        result = waveOutWrite(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
-        If result <> 0 Then Throw New Exception("waveOutWrite failed")
-
-        ' Wait for playback to finish
-        Do Until (header.dwFlags And WHDR_DONE) <> 0
-            ' Pumps UI messages so a stop request can be seen while this blocks.
-            System.Windows.Forms.Application.DoEvents()
-            If Form1.isStopped Then
-                waveOutReset(hWave)
-                Exit Do
-            End If
-            Thread.Sleep(10)
-        Loop
-
         ' The header is unprepared before the device closes, and the unmanaged buffer is freed
-        ' only after both calls.
-        waveOutUnprepareHeader(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
-        waveOutClose(hWave)
-        marshal.FreeHGlobal(hBuffer)
+        ' only after both calls, also when preparing or writing the header fails.
+        Try
+            result = waveOutPrepareHeader(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
+            If result <> 0 Then Throw New Exception("PrepareHeader failed")
+            result = waveOutWrite(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
+            If result <> 0 Then Throw New Exception("waveOutWrite failed")
+
+            ' Wait for playback to finish
+            Do Until (header.dwFlags And WHDR_DONE) <> 0
+                ' Pumps UI messages so a stop request can be seen while this blocks.
+                System.Windows.Forms.Application.DoEvents()
+                If Form1.isStopped Then
+                    waveOutReset(hWave)
+                    Exit Do
+                End If
+                Thread.Sleep(10)
+            Loop
+        Finally
+            waveOutUnprepareHeader(hWave, header, marshal.SizeOf(GetType(WAVEHDR)))
+            waveOutClose(hWave)
+            marshal.FreeHGlobal(hBuffer)
+        End Try
     End Sub
 
 End Class
