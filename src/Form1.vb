@@ -43,16 +43,16 @@ Public Class Form1
         compressionCode = GetShort(bytes, 20)
         sb.Append($"Compression Code: {compressionCode}, ")
         If (compressionCode = 1) Then
-            sb.Append($"not compressed {Chr(13) & Chr(10)}")
+            sb.Append($"not compressed {vbCrLf}")
             Dim channels As Integer
             channels = GetShort(bytes, 22)
             sb.Append($"Channels: {channels}")
             If (channels = 1) Then
-                sb.Append($", Mono {Chr(13) & Chr(10)}")
+                sb.Append($", Mono {vbCrLf}")
             ElseIf (channels = 2) Then
-                sb.Append($", Stereo {Chr(13) & Chr(10)}")
+                sb.Append($", Stereo {vbCrLf}")
             Else
-                sb.Append($"{Chr(13) & Chr(10)}")
+                sb.Append(vbCrLf)
             End If
             sb.AppendLine($"Sample Rate: {GetInt(bytes, 24)}")
 
@@ -76,28 +76,28 @@ Public Class Form1
         Else
             Select Case compressionCode
                 Case &H1
-                    sb.Append($"PCM/uncompressed {Chr(13) & Chr(10)}")
+                    sb.Append($"PCM/uncompressed {vbCrLf}")
                 Case &H2
-                    sb.Append($"Microsoft ADPCM {Chr(13) & Chr(10)}")
+                    sb.Append($"Microsoft ADPCM {vbCrLf}")
                 Case &H6
-                    sb.Append($"ITU G.711 a-law {Chr(13) & Chr(10)}")
+                    sb.Append($"ITU G.711 a-law {vbCrLf}")
                 Case &H7
-                    sb.Append($"ITU G.711 µ-law {Chr(13) & Chr(10)}")
+                    sb.Append($"ITU G.711 µ-law {vbCrLf}")
                 Case &H11
-                    sb.Append($"IMA ADPCM {Chr(13) & Chr(10)}")
+                    sb.Append($"IMA ADPCM {vbCrLf}")
                 Case &H14
-                    sb.Append($"ITU G.723 ADPCM (Yamaha) {Chr(13) & Chr(10)}")
+                    sb.Append($"ITU G.723 ADPCM (Yamaha) {vbCrLf}")
                 Case &H31
-                    sb.Append($"GSM 6.10 {Chr(13) & Chr(10)}")
+                    sb.Append($"GSM 6.10 {vbCrLf}")
                 Case &H40
-                    sb.Append($"ITU G.721 ADPCM {Chr(13) & Chr(10)}")
+                    sb.Append($"ITU G.721 ADPCM {vbCrLf}")
                 Case &H50
-                    sb.Append($"MPEG {Chr(13) & Chr(10)}")
+                    sb.Append($"MPEG {vbCrLf}")
                 ' &HFFFF is the Integer 65535, which is what GetShort yields for bytes FF FF.
                 Case &HFFFF
-                    sb.Append($"Experimental {Chr(13) & Chr(10)}")
+                    sb.Append($"Experimental {vbCrLf}")
                 Case Else
-                    sb.Append($"unknown compression {Chr(13) & Chr(10)}")
+                    sb.Append($"unknown compression {vbCrLf}")
             End Select
 
         End If
@@ -183,17 +183,17 @@ Public Class Form1
         compressionCode = GetShort(bytes, 20)
         sb.Append($"Compression Code: {compressionCode}, ")
         If (compressionCode = 1) Then
-            sb.Append($"not compressed {Chr(13) & Chr(10)}")
+            sb.Append($"not compressed {vbCrLf}")
             Dim channels As Integer
             channels = GetShort(bytes, 22)
             sb.Append($"Channels: {channels}")
             If (channels = 1) Then
-                sb.Append($", Mono {Chr(13) & Chr(10)}")
+                sb.Append($", Mono {vbCrLf}")
             ElseIf (channels = 2) Then
-                sb.Append($", Stereo {Chr(13) & Chr(10)}")
+                sb.Append($", Stereo {vbCrLf}")
             Else
                 If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
-                sb.Append($"{Chr(13) & Chr(10)}")
+                sb.Append(vbCrLf)
             End If
 
             Dim rate As Integer
