@@ -275,22 +275,22 @@ Public Class Form1
     End Sub
 
 
-    Private Function GetChunkSize(aa() As Byte, startIndex As Integer) As String
+    Private Function GetChunkSize(bytes() As Byte, startIndex As Integer) As String
         ' Four bytes, little-endian (uint32), summed as Long: for example 24 08 00 00 gives
         ' 36 + 256 * 8 = 2084.
-        Return (aa(startIndex) + (256L * aa(startIndex + 1)) + (65536L * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString()
+        Return (bytes(startIndex) + (256L * bytes(startIndex + 1)) + (65536L * bytes(startIndex + 2)) + (16777216L * bytes(startIndex + 3))).ToString()
     End Function
 
-    Private Function GetShort(aa() As Byte, startIndex As Integer) As String
+    Private Function GetShort(bytes() As Byte, startIndex As Integer) As String
         ' Little-endian 16-bit value, unsigned, 0 to 65535. For example 01 00 gives 1. The String
         ' result is converted back when assigned to an Integer.
-        Return (aa(startIndex) + (256 * aa(startIndex + 1))).ToString()
+        Return (bytes(startIndex) + (256 * bytes(startIndex + 1))).ToString()
     End Function
 
-    Private Function GetInt(aa() As Byte, startIndex As Integer) As String
+    Private Function GetInt(bytes() As Byte, startIndex As Integer) As String
         ' Three-byte little-endian sum, enough for the rate fields it reads. For example the rate
         ' bytes 44 AC 00 give 68 + 256 * 172 = 44100.
-        Return (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString()
+        Return (bytes(startIndex) + (256 * bytes(startIndex + 1)) + (65536 * bytes(startIndex + 2))).ToString()
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
