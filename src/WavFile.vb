@@ -131,13 +131,13 @@ Public Class WavFile
     Public Shared Sub PlayPCM(pcmData As Short(), channels As Integer, sampleRate As Integer, bitsPerSample As Integer)
         ' Block align is bytes per frame: 2 channels of 16 bits give 4, and at 44100 Hz that is
         ' 176400 bytes per second.
-        Dim format As New WavFile.WAVEFORMATEX With {
+        Dim format As New WAVEFORMATEX With {
             .wFormatTag = 1, ' PCM
             .nChannels = channels,
             .nSamplesPerSec = sampleRate,
             .wBitsPerSample = bitsPerSample,
-            .nBlockAlign = CType((channels * bitsPerSample \ 8), UInt16),
-            .nAvgBytesPerSec = CType((sampleRate * (channels * bitsPerSample \ 8)), UInt32)
+            .nBlockAlign = channels * bitsPerSample \ 8,
+            .nAvgBytesPerSec = sampleRate * (channels * bitsPerSample \ 8)
         }
 
         ' &HFFFFFFFF = WAVE_MAPPER (default audio device)
@@ -150,9 +150,9 @@ Public Class WavFile
         Dim hBuffer = marshal.AllocHGlobal(size)
         marshal.Copy(pcmData, 0, hBuffer, pcmData.Length)
 
-        Dim header As New WavFile.WAVEHDR With {
+        Dim header As New WAVEHDR With {
             .lpData = hBuffer,
-            .dwBufferLength = CType(size, UInt32)
+            .dwBufferLength = size
         }
 
         ' The header is unprepared before the device closes, and the unmanaged buffer is freed
